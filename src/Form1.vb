@@ -3,9 +3,6 @@ Imports JK_Bibliotekax_4.Module_JK_Tabele
 Imports JK_Bibliotekax_4.JK_Funkcje_Graficzne
 Imports JK_Bibliotekax_4.JK_Module_Optima
 
-Imports CDNHeal = CDNHeal
-Imports CDNBase = CDNBase
-Imports CDNRVAT = CDNRVAT
 
 
 ''' <summary>
