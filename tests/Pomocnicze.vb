@@ -1,3 +1,6 @@
+' The program keeps its state in modules, as it runs one window at a time: so do the tests.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>What the tests share: one UI thread, a fresh copy of the sample company, answers to dialogs.</summary>
 Public Module Pomocnicze
 
@@ -21,14 +24,26 @@ Public Module Pomocnicze
             Gotowe.WaitOne()
         End If
         Dim Blad As Exception = Nothing
+        Dim Nieoczekiwane As New List(Of String)
         Kontrolka.Invoke(Sub()
+                             ' A dialog that no answer closes fails the test instead of stopping it.
+                             Dim Straz As New Timer With {.Interval = 10000}
+                             AddHandler Straz.Tick, Sub()
+                                                        For Each f In Application.OpenForms.Cast(Of Form).Where(Function(o) o.Modal).ToList
+                                                            Nieoczekiwane.Add(f.Text)
+                                                            f.Close()
+                                                        Next
+                                                    End Sub
+                             Straz.Start()
                              Try
                                  Akcja()
                              Catch ex As Exception
                                  Blad = ex
                              End Try
+                             Straz.Dispose()
                          End Sub)
         If Blad IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(Blad).Throw()
+        Assert.Empty(Nieoczekiwane)
     End Sub
 
     ''' <summary>A fresh copy of the sample company in a new folder that the Optima stand-in reads; returns the company file.</summary>
