@@ -259,8 +259,8 @@ Public Class Form1
                                 End If
                             Else
                                 ' For a value starting with "_", the lookup uses the code after
-                                ' the first two characters.
-                                KRef = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='" & Mid(NumerNIP, 3).Trim.Replace("'", "''") & "'")
+                                ' the "_", the Akronim that Dodaj_KNT gives such a customer.
+                                KRef = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='" & Mid(NumerNIP, 2).Trim.Replace("'", "''") & "'")
                             End If
                         Else
                             KRef = Uzyj_KNT_Nieokreslony(KRef, JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.KntID)
@@ -383,7 +383,7 @@ Public Class Form1
                                     KRef = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nip = '" & NumerNIP.Replace("'", "''") & "'")
                                 End If
                             Else
-                                KRef = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='" & Mid(NumerNIP, 3).Trim.Replace("'", "''") & "'")
+                                KRef = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='" & Mid(NumerNIP, 2).Trim.Replace("'", "''") & "'")
                             End If
                         Else
                             KRef = Uzyj_KNT_Nieokreslony(KRef, JK_Dokumenty_H.Dokumenty(i).Naglowek.KntID)
@@ -503,7 +503,7 @@ Public Class Form1
                                     KRef = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nip = '" & NumerNIP.Replace("'", "''") & "'")
                                 End If
                             Else
-                                KRef = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='" & Mid(NumerNIP, 3).Trim.Replace("'", "''") & "'")
+                                KRef = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='" & Mid(NumerNIP, 2).Trim.Replace("'", "''") & "'")
                             End If
                         Else
                             KRef = Uzyj_KNT_Nieokreslony(KRef, JK_Dokumenty_F.Dokumenty(i).Naglowek.KntID)
