@@ -7,8 +7,8 @@ Namespace CDNHeal
         Friend Sesja As CDNBase.AdoSession
 
         Public Function Item(ByVal Filtr As String) As Kontrahent
-            Item = New Kontrahent(Sesja)
             Dim e = CDNBase.Rekord.Znajdz(Sesja.Dane.Root.<Kontrahenci>.<Kontrahent>, Filtr)
+            Item = New Kontrahent(Sesja)
             CDNBase.Rekord.Pola_Z_Xml(Item, e)
             CDNBase.Rekord.Pola_Z_Xml(Item.Adres, e)
             CDNBase.Rekord.Pola_Z_Xml(Item.NumerNIP, e)
