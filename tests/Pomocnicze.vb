@@ -46,14 +46,23 @@ Public Module Pomocnicze
         Assert.Empty(Nieoczekiwane)
     End Sub
 
-    ''' <summary>A fresh copy of the sample company in a new folder that the Optima stand-in reads; returns the company file.</summary>
+    ''' <summary>
+    ''' A fresh start: a copy of the sample company in a new folder that the Optima stand-in reads, and an
+    ''' empty status window. Returns the company file.
+    ''' </summary>
     Public Function Nowa_Firma() As String
         Dim Folder = IO.Path.Combine(IO.Path.GetTempPath, "firmy_" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(Folder)
         Dim Plik = IO.Path.Combine(Folder, "Firma_Demo.xml")
         IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Firmy", "Firma_Demo.xml"), Plik)
         Environment.SetEnvironmentVariable("OPTIMA_FIRMY", Folder)
+        If Okno_Status IsNot Nothing Then Okno_Status.RichTextBox_Opis.Clear()
         Return Plik
+    End Function
+
+    ''' <summary>What the status window shows.</summary>
+    Public Function Status() As String
+        Return If(Okno_Status Is Nothing, "", Okno_Status.RichTextBox_Opis.Text)
     End Function
 
     ''' <summary>Answers the next window titled Tytul that shows while the test runs.</summary>

@@ -2,8 +2,8 @@ Public Class Test_Start
 
     <Fact>
     Public Sub Okno_DEMO_z_firmami()
-        Nowa_Firma()
         Na_Watku_UI(Sub()
+                        Nowa_Firma()
                         Using f As New JK_ImportVAT_WFMAG.Form1
                             f.Show()
                             Assert.Equal("Import VAT z WFmag XML [DEMO ver." & GetType(JK_ImportVAT_WFMAG.Form1).Assembly.GetName.Version.ToString & "]", f.Text)
