@@ -22,7 +22,7 @@ Public Module Module_JK_Progres
     Public Sub JK_Progres_Pokaz_Center_Form(ByVal Forma As Form, ByVal Progres As Form)
         Progres.StartPosition = FormStartPosition.Manual
         Progres.Location = New Point(Forma.Left + (Forma.Width - Progres.Width) \ 2, Forma.Top + (Forma.Height - Progres.Height) \ 2)
-        If Progres.Owner Is Nothing Then Progres.Owner = Forma
+        Progres.Owner = Forma
         Progres.Show()
         Progres.Refresh()
     End Sub
