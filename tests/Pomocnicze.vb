@@ -13,7 +13,6 @@ Public Module Pomocnicze
             Dim Gotowe As New Threading.ManualResetEvent(False)
             Watek = New Threading.Thread(Sub()
                                              Kontrolka = New Control
-                                             Kontrolka.CreateControl()
                                              Dim h = Kontrolka.Handle
                                              Gotowe.Set()
                                              Application.Run()
