@@ -235,7 +235,7 @@ Public Class Form1
                 ' Optima. For example, "123-45-67 890" becomes "1234567890".
                 Dim NumerNIP As String = (JK_Kontrahenci.OddajKontrahenta_ID2NIP(JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.KntID) & "").ToString.Replace(" ", "").Replace("-", "").Trim()
 
-                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_H_PR.Dokumenty.Length & ") Generuję zapisy vat dla kontrahenta: " & NumerNIP & vbNewLine & JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.KntID).NAZWA.ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim, False, "", False, False)
+                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_H_PR.Dokumenty.Length & ") Generuję zapisy vat dla kontrahenta: " & NumerNIP & vbNewLine & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim, False, "", False, False)
                 TSL_Status.Text = "(" & licznik & " z " & JK_Dokumenty_H_PR.Dokumenty.Length & ") Generuję zapisy dla: " & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim
                 My.Application.DoEvents()
                 Try
@@ -364,7 +364,7 @@ Public Class Form1
 
                 Dim NumerNIP As String = (JK_Kontrahenci.OddajKontrahenta_ID2NIP(JK_Dokumenty_H.Dokumenty(i).Naglowek.KntID) & "").ToString.Replace(" ", "").Replace("-", "").Trim()
 
-                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_H.Dokumenty.Length & ") Generuję zapisy vat dla kontrahenta: " & NumerNIP & vbNewLine & JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_H.Dokumenty(i).Naglowek.KntID).NAZWA.ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_H.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim, False, "", False, False)
+                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_H.Dokumenty.Length & ") Generuję zapisy vat dla kontrahenta: " & NumerNIP & vbNewLine & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_H.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_H.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim, False, "", False, False)
                 TSL_Status.Text = "(" & licznik & " z " & JK_Dokumenty_H.Dokumenty.Length & ") Generuję zapisy dla: " & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_H.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_H.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim
                 My.Application.DoEvents()
                 Try
@@ -482,7 +482,7 @@ Public Class Form1
 
                 Dim NumerNIP As String = (JK_Kontrahenci.OddajKontrahenta_ID2NIP(JK_Dokumenty_F.Dokumenty(i).Naglowek.KntID) & "").ToString.Replace(" ", "").Replace("-", "").Trim()
 
-                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_F.Dokumenty.Length & ") Generuję zapisy vat dla kontrahenta: " & NumerNIP & vbNewLine & JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_F.Dokumenty(i).Naglowek.KntID).NAZWA.ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_F.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim, False, "", False, False)
+                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_F.Dokumenty.Length & ") Generuję zapisy vat dla kontrahenta: " & NumerNIP & vbNewLine & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_F.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_F.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim, False, "", False, False)
                 TSL_Status.Text = "(" & licznik & " z " & JK_Dokumenty_F.Dokumenty.Length & ") Generuję zapisy dla: " & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_F.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_F.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim
                 My.Application.DoEvents()
                 Try
@@ -1216,7 +1216,7 @@ Public Class Form1
             For i = 0 To JK_Dokumenty_M.Dokumenty.Length - 1
                 licznik = licznik + 1
 
-                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_M.Dokumenty.Length & ") Generuję zapisy E.D. dla kontrahenta: " & (JK_Kontrahenci.OddajKontrahenta_ID2NIP(JK_Dokumenty_M.Dokumenty(i).Naglowek.KntID) & "").ToString.Trim & vbNewLine & JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_M.Dokumenty(i).Naglowek.KntID).NAZWA.ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_M.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim, False, "", False, False)
+                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_M.Dokumenty.Length & ") Generuję zapisy E.D. dla kontrahenta: " & (JK_Kontrahenci.OddajKontrahenta_ID2NIP(JK_Dokumenty_M.Dokumenty(i).Naglowek.KntID) & "").ToString.Trim & vbNewLine & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_M.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_M.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim, False, "", False, False)
                 TSL_Status.Text = "(" & licznik & " z " & JK_Dokumenty_M.Dokumenty.Length & ") Generuję zapisy dla: " & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_M.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_M.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim
                 My.Application.DoEvents()
                 Try
@@ -1260,6 +1260,9 @@ Public Class Form1
                         Ed = JK_OPT_Sesja.CreateObject("CDN.EwidencjeDodatkowe")
                     End If
                 Catch ex As Exception
+                    ' The failed document's half-filled record leaves the session, so the batch's
+                    ' Save does not take it.
+                    Ed.Delete(E)
                     If Not IsNothing(ex.InnerException) Then
                         Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! " & vbNewLine & ex.Message & vbNewLine & ex.InnerException.Message, False, "", False, False)
                     Else

@@ -95,6 +95,11 @@ Namespace CDNRVAT
             Return New EwidencjaDodatkowa(Sesja)
         End Function
 
+        ''' <summary>Drops a record from the session, so its Save does not write it.</summary>
+        Public Sub Delete(ByVal Rekord As EwidencjaDodatkowa)
+            Sesja.Rekordy.Remove(Rekord)
+        End Sub
+
     End Class
 
     Public Class EwidencjaDodatkowa

@@ -134,6 +134,24 @@ Public Class Test_Import
     End Sub
 
     <Fact>
+    Public Sub Blad_dokumentu_nie_zatrzymuje_kroku()
+        Na_Watku_UI(Sub()
+                        Dim Firma = Nowa_Firma()
+                        Dim Bez_Nazwy = Kontrahent(1, "526-000-12-46", "")
+                        Bez_Nazwy.<NAZWA>.Remove()
+                        Dim Bez_Pozycji = Dokument("M", "WZ/2", 1, "40.00", "49.20")
+                        Bez_Pozycji.<POZYCJE_DOKUMENTU>.Remove()
+                        Importuj(Plik_XML({Dokument("F", "F/1", 1, "10.00", "12.30", Forma:="gotówka"), Dokument("F", "F/2", 1, "20.00", "24.60", Forma:="gotówka"),
+                                           Dokument("M", "WZ/1", 1, "40.00", "49.20"), Bez_Pozycji, Dokument("M", "WZ/3", 1, "30.00", "36.90")}, {Bez_Nazwy}))
+
+                        Dim Dane = XDocument.Load(Firma).Root
+                        Assert.Equal({"F/1", "F/2"}, Dane.<RejestryVat>.<VAT>.Select(Function(v) v.@Dokument))
+                        Assert.Contains("Błąd generowania zapisu VAT!", Status())
+                        Assert.Equal({"WZ/1", "WZ/3"}, Dane.<EwidencjeDodatkowe>.<EwidencjaDodatkowa>.Select(Function(e) e.@NumerObcy))
+                    End Sub)
+    End Sub
+
+    <Fact>
     Public Sub Brak_firmy_blad_logowania()
         Na_Watku_UI(Sub()
                         Nowa_Firma()
