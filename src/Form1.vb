@@ -120,10 +120,12 @@ Public Class Form1
                                     ' that is not a number lands in the Catch, gets Export 1, and
                                     ' is still stored below as Akronim and NipE.
                                     Dim nip_liczba As Long = CLng(_NumerNIP)
-                                    ' When SprawdzNIP returns 0, the number is blanked before it
-                                    ' is stored in Akronim and NipE.
+                                    ' When SprawdzNIP returns 0, the code becomes the tick number
+                                    ' that the message shows, and the number is blanked before it
+                                    ' is stored in NipE.
                                     If rKontrahent_KNT.NumerNIP.SprawdzNIP("", _NumerNIP) = 0 Then
-                                        Form_Status_Dodaj_Opis("#PBłędny NIP: " & _NumerNIP & " !|Akronimem kontrahenta będzie: " & Now.Ticks, False, "", False, False)
+                                        rKontrahent_KNT.Akronim = Now.Ticks
+                                        Form_Status_Dodaj_Opis("#PBłędny NIP: " & _NumerNIP & " !|Akronimem kontrahenta będzie: " & rKontrahent_KNT.Akronim, False, "", False, False)
                                         _NumerNIP = ""
                                     End If
                                 Catch ex As Exception
@@ -131,7 +133,7 @@ Public Class Form1
                                 End Try
                             End If
 
-                            rKontrahent_KNT.Akronim = _NumerNIP
+                            If _NumerNIP <> "" Then rKontrahent_KNT.Akronim = _NumerNIP
                             rKontrahent_KNT.NipE = _NumerNIP
                         Else
                             ' No tax number at all: Now.Ticks gives a code that differs on each

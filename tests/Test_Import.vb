@@ -79,18 +79,20 @@ Public Class Test_Import
 
                         Importuj(Plik_XML(Dokumenty("A/"), Kontrahenci))
                         Dim Po_Pierwszym = XDocument.Load(Firma).Root.<Kontrahenci>.<Kontrahent>.ToList
-                        Assert.Equal({"!NIEOKREŚLONY!", "5260001246", "123456789", "AB1", "KOD7", ""}, Po_Pierwszym.Select(Function(k) k.@Akronim))
+                        Assert.Equal({"!NIEOKREŚLONY!", "5260001246", "123456789", "AB1", "KOD7"}, Po_Pierwszym.Take(5).Select(Function(k) k.@Akronim))
                         Dim Niemiecki = Po_Pierwszym(2)
                         Assert.Equal({"DE", "123456789", "3"}, {Niemiecki.@NIPKraj, Niemiecki.@NipE, Niemiecki.@Export})
                         Assert.Equal({"AB1", "1"}, {Po_Pierwszym(3).@GLN, Po_Pierwszym(3).@Export})
                         Assert.Equal("1", Po_Pierwszym(4).@Finalny)
                         Assert.Equal({"", "Zły NIP Sp. z o.o."}, {Po_Pierwszym(5).@NipE, Po_Pierwszym(5).@Nazwa1})
-                        Assert.Contains("Błędny NIP: 1234567890", Status())
+                        Assert.Matches("^\d+$", Po_Pierwszym(5).@Akronim)
+                        Assert.Contains("Akronimem kontrahenta będzie: " & Po_Pierwszym(5).@Akronim, Status())
+                        Assert.Equal(Po_Pierwszym(5).@Akronim, XDocument.Load(Firma).Root.<RejestryVat>.<VAT>.Last.<Podmiot>.@Akronim)
 
-                        ' A second import finds each of them again; no contractor is added.
+                        ' A second import finds the others again; the one with the wrong NIP gets a new code.
                         Importuj(Plik_XML(Dokumenty("B/"), Kontrahenci))
                         Dim Dane = XDocument.Load(Firma).Root
-                        Assert.Equal(Po_Pierwszym.Count, Dane.<Kontrahenci>.<Kontrahent>.Count)
+                        Assert.Equal(Po_Pierwszym.Count + 1, Dane.<Kontrahenci>.<Kontrahent>.Count)
                         Assert.Equal({"5260001246", "123456789", "AB1", "KOD7"}, Dane.<RejestryVat>.<VAT>.Where(Function(v) v.@Dokument.StartsWith("B/")).Take(4).Select(Function(v) v.<Podmiot>.@Akronim))
                     End Sub)
     End Sub
