@@ -14,8 +14,6 @@ Public Module Module_OPT
             JK_OPT_Nieokreslony = Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='!NIEOKREŚLONY!'")
         End If
 
-        JK_OPT_Uzyj_KNT_Nieokreslony = Type.GetType("CDNHeal.Kontrahent")
-
         JK_OPT_Uzyj_KNT_Nieokreslony = JK_OPT_Nieokreslony
 
         ' Strips spaces and dashes, e.g. "123-456 78 90" becomes "1234567890".
@@ -41,8 +39,6 @@ Public Module Module_OPT
     ''' when it fails validation, or on any exception.
     ''' </summary>
     Public Function JK_OPT_Dodaj_KNT(ByVal _czy_Nieokreslony As Boolean, ByVal _czy_Dodatkowe As Boolean, ByVal _Dodatkowe As String, ByVal _NIP As String, ByVal _Nazwa As String, ByVal _KodPocztowy As String, ByVal _Miasto As String, ByVal _Ulica As String) As Object
-
-        JK_OPT_Dodaj_KNT = Type.GetType("CDNHeal.Kontrahent")
 
         If _czy_Nieokreslony Then
 
