@@ -70,8 +70,7 @@ Public Class Form1
     ''' failure while creating falls back to !NIEOKREŚLONY!.
     ''' </summary>
     Public Function Dodaj_KNT(ByVal id_KNT As Integer) As CDNHeal.Kontrahent
-        Dim rKontrahent_KNT As New CDNHeal.Kontrahent
-        rKontrahent_KNT = Nothing
+        Dim rKontrahent_KNT As CDNHeal.Kontrahent = Nothing
 
         If RadioButton_Nieokreslony.Checked Then
             Form_Status_Dodaj_Opis("#PUżyję kontrahenta: !NIEOKREŚLONY!", False, "", False, False)
@@ -83,7 +82,6 @@ Public Class Form1
 
             sesja_KNT = JK_OPT_Login.CreateSession
             Try
-                sesja_KNT = JK_OPT_Login.CreateSession
                 Podmioty = sesja_KNT.CreateObject("CDN.Kontrahenci")
 
                 ' The new customer lives in sesja_KNT, not in the session of the VAT record. It is
@@ -184,9 +182,7 @@ Public Class Form1
 
         sesja_KNT = JK_OPT_Login.CreateSession
 
-
-        Dim test_nazwa As String = "!NIEOKREŚLONY!"
-        rKontrahent_KNT = sesja_KNT.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='" & test_nazwa & "'")
+        rKontrahent_KNT = sesja_KNT.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='!NIEOKREŚLONY!'")
 
         Dim _NumerNIP = (JK_Kontrahenci.OddajKontrahenta_ID2NIP(id_KNT) & "").ToString.Replace(" ", "").Replace("-", "").Trim()
         ' The NIP is copied only when it is all digits and SprawdzNIP does not return 0. Values
