@@ -78,7 +78,7 @@ Public Class Form1
             rKontrahent_KNT = Uzyj_KNT_Nieokreslony(rKontrahent_KNT, id_KNT)
         Else
             'blok dodawania kontrahenta:
-            Dim _NumerNIP = (JK_Kontrahenci.OddajKontrahenta_ID2NIP(id_KNT) & "").ToString.Replace(" ", "").Replace("-", "").Trim()
+            Dim _NumerNIP = (JK_Kontrahenci.OddajKontrahenta_ID2NIP(id_KNT) & "").Replace(" ", "").Replace("-", "").Trim()
 
             sesja_KNT = JK_OPT_Login.CreateSession
             Try
@@ -148,24 +148,24 @@ Public Class Form1
                 ' The name is split into 50-character parts. A 120-character name fills Nazwa1
                 ' with 1-50, Nazwa2 with 51-100 and Nazwa3 with 101-120; anything past 150
                 ' characters is dropped.
-                rKontrahent_KNT.Nazwa1 = Mid((JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & "").ToString, 1, 50)
-                rKontrahent_KNT.Nazwa2 = Mid((JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & "").ToString, 51, 50)
-                rKontrahent_KNT.Nazwa3 = Mid((JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & "").ToString, 101, 50)
-                rKontrahent_KNT.Adres.Dodatkowe = (JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).ADRES & "").ToString & ""
-                rKontrahent_KNT.Adres.Ulica = (JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).Ulica & "").ToString & ""
-                rKontrahent_KNT.Adres.KodPocztowyZKreska = (JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).KOD_POCZTOWY & "").ToString
-                rKontrahent_KNT.Adres.Miasto = (JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).Miasto & "").ToString
+                rKontrahent_KNT.Nazwa1 = Mid(JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & "", 1, 50)
+                rKontrahent_KNT.Nazwa2 = Mid(JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & "", 51, 50)
+                rKontrahent_KNT.Nazwa3 = Mid(JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & "", 101, 50)
+                rKontrahent_KNT.Adres.Dodatkowe = JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).ADRES & ""
+                rKontrahent_KNT.Adres.Ulica = JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).Ulica & ""
+                rKontrahent_KNT.Adres.KodPocztowyZKreska = JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).KOD_POCZTOWY & ""
+                rKontrahent_KNT.Adres.Miasto = JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).Miasto & ""
 
                 ' Must run before the lookup below, which reads the saved record back by its code.
                 sesja_KNT.Save()
-                Form_Status_Dodaj_Opis("#PDodano kontrahenta: " & (JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & "").ToString & " , NIP: " & _NumerNIP, False, "", False, False)
+                Form_Status_Dodaj_Opis("#PDodano kontrahenta: " & JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & " , NIP: " & _NumerNIP, False, "", False, False)
 
                 ' Re-reads the customer by Akronim so the caller gets the stored record. Single
                 ' quotes are doubled to keep the filter text valid.
                 rKontrahent_KNT = sesja_KNT.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='" & (rKontrahent_KNT.Akronim & "").Replace("'", "''") & "'")
 
             Catch ex As Exception
-                Form_Status_Dodaj_Opis("#PBłąd dodawania kontrahenta: " & (JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & "").ToString & " , NIP: " & _NumerNIP & "|Użyję kontrahenta: !NIEOKREŚLONY!", False, "", False, False)
+                Form_Status_Dodaj_Opis("#PBłąd dodawania kontrahenta: " & JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & " , NIP: " & _NumerNIP & "|Użyję kontrahenta: !NIEOKREŚLONY!", False, "", False, False)
 
                 rKontrahent_KNT = Uzyj_KNT_Nieokreslony(rKontrahent_KNT, id_KNT)
             End Try
@@ -184,7 +184,7 @@ Public Class Form1
 
         rKontrahent_KNT = sesja_KNT.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='!NIEOKREŚLONY!'")
 
-        Dim _NumerNIP = (JK_Kontrahenci.OddajKontrahenta_ID2NIP(id_KNT) & "").ToString.Replace(" ", "").Replace("-", "").Trim()
+        Dim _NumerNIP = (JK_Kontrahenci.OddajKontrahenta_ID2NIP(id_KNT) & "").Replace(" ", "").Replace("-", "").Trim()
         ' The NIP is copied only when it is all digits and SprawdzNIP does not return 0. Values
         ' starting with "_" are skipped without a message, and prefixed values such as "DE..."
         ' fail CLng and are reported.
@@ -203,13 +203,13 @@ Public Class Form1
             End If
         End If
 
-        rKontrahent_KNT.Nazwa1 = Mid((JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & "").ToString, 1, 50)
-        rKontrahent_KNT.Nazwa2 = Mid((JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & "").ToString, 51, 50)
-        rKontrahent_KNT.Nazwa3 = Mid((JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & "").ToString, 101, 50)
-        rKontrahent_KNT.Adres.Dodatkowe = (JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).ADRES & "").ToString & ""
-        rKontrahent_KNT.Adres.Ulica = (JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).Ulica & "").ToString & ""
-        rKontrahent_KNT.Adres.KodPocztowyZKreska = (JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).KOD_POCZTOWY & "").ToString
-        rKontrahent_KNT.Adres.Miasto = (JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).Miasto & "").ToString
+        rKontrahent_KNT.Nazwa1 = Mid(JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & "", 1, 50)
+        rKontrahent_KNT.Nazwa2 = Mid(JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & "", 51, 50)
+        rKontrahent_KNT.Nazwa3 = Mid(JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).NAZWA1 & "", 101, 50)
+        rKontrahent_KNT.Adres.Dodatkowe = JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).ADRES & ""
+        rKontrahent_KNT.Adres.Ulica = JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).Ulica & ""
+        rKontrahent_KNT.Adres.KodPocztowyZKreska = JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).KOD_POCZTOWY & ""
+        rKontrahent_KNT.Adres.Miasto = JK_Kontrahenci.OddajKontrahenta_ID(id_KNT).Miasto & ""
         Return rKontrahent_KNT
     End Function
 
@@ -231,10 +231,10 @@ Public Class Form1
 
                 ' Spaces and hyphens are removed so the value matches how NIPs are compared in
                 ' Optima. For example, "123-45-67 890" becomes "1234567890".
-                Dim NumerNIP As String = (JK_Kontrahenci.OddajKontrahenta_ID2NIP(JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.KntID) & "").ToString.Replace(" ", "").Replace("-", "").Trim()
+                Dim NumerNIP As String = (JK_Kontrahenci.OddajKontrahenta_ID2NIP(JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.KntID) & "").Replace(" ", "").Replace("-", "").Trim()
 
-                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_H_PR.Dokumenty.Length & ") Generuję zapisy vat dla kontrahenta: " & NumerNIP & vbNewLine & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim, False, "", False, False)
-                TSL_Status.Text = "(" & licznik & " z " & JK_Dokumenty_H_PR.Dokumenty.Length & ") Generuję zapisy dla: " & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim
+                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_H_PR.Dokumenty.Length & ") Generuję zapisy vat dla kontrahenta: " & NumerNIP & vbNewLine & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.KntID).NAZWA & "").Trim & vbNewLine & "Dokument: " & JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.NumerObcy.Trim, False, "", False, False)
+                TSL_Status.Text = "(" & licznik & " z " & JK_Dokumenty_H_PR.Dokumenty.Length & ") Generuję zapisy dla: " & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.KntID).NAZWA & "").Trim & vbNewLine & "Dokument: " & JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.NumerObcy.Trim
                 My.Application.DoEvents()
                 Try
                     ' A fresh session per document means a failed or duplicate record is dropped
@@ -272,7 +272,7 @@ Public Class Form1
                     If KRef.NipE.Length > 5 Then v.NipE = KRef.NipE
 
                     v.JPK_FA = 1
-                    v.Dokument = JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim
+                    v.Dokument = JK_Dokumenty_H_PR.Dokumenty(i).Naglowek.NumerObcy.Trim
                     v.Typ = 2
                     v.Rejestr = "Sprzedaż"
                     Form_Status_Dodaj_Opis("#S    Ustawiono rejestr: " & v.Rejestr, False, "", False, False)
@@ -360,10 +360,10 @@ Public Class Form1
             For i = 0 To JK_Dokumenty_H.Dokumenty.Length - 1
                 licznik = licznik + 1
 
-                Dim NumerNIP As String = (JK_Kontrahenci.OddajKontrahenta_ID2NIP(JK_Dokumenty_H.Dokumenty(i).Naglowek.KntID) & "").ToString.Replace(" ", "").Replace("-", "").Trim()
+                Dim NumerNIP As String = (JK_Kontrahenci.OddajKontrahenta_ID2NIP(JK_Dokumenty_H.Dokumenty(i).Naglowek.KntID) & "").Replace(" ", "").Replace("-", "").Trim()
 
-                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_H.Dokumenty.Length & ") Generuję zapisy vat dla kontrahenta: " & NumerNIP & vbNewLine & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_H.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_H.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim, False, "", False, False)
-                TSL_Status.Text = "(" & licznik & " z " & JK_Dokumenty_H.Dokumenty.Length & ") Generuję zapisy dla: " & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_H.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_H.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim
+                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_H.Dokumenty.Length & ") Generuję zapisy vat dla kontrahenta: " & NumerNIP & vbNewLine & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_H.Dokumenty(i).Naglowek.KntID).NAZWA & "").Trim & vbNewLine & "Dokument: " & JK_Dokumenty_H.Dokumenty(i).Naglowek.NumerObcy.Trim, False, "", False, False)
+                TSL_Status.Text = "(" & licznik & " z " & JK_Dokumenty_H.Dokumenty.Length & ") Generuję zapisy dla: " & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_H.Dokumenty(i).Naglowek.KntID).NAZWA & "").Trim & vbNewLine & "Dokument: " & JK_Dokumenty_H.Dokumenty(i).Naglowek.NumerObcy.Trim
                 My.Application.DoEvents()
                 Try
                     JK_OPT_Sesja = JK_OPT_Login.CreateSession
@@ -394,7 +394,7 @@ Public Class Form1
                     If KRef.NipE.Length > 5 Then v.NipE = KRef.NipE
 
                     v.JPK_FA = 1
-                    v.Dokument = JK_Dokumenty_H.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim
+                    v.Dokument = JK_Dokumenty_H.Dokumenty(i).Naglowek.NumerObcy.Trim
                     v.Typ = 2
                     v.Rejestr = "Sprzedaż"
                     Form_Status_Dodaj_Opis("#S    Ustawiono rejestr: " & v.Rejestr, False, "", False, False)
@@ -478,10 +478,10 @@ Public Class Form1
             For i = 0 To JK_Dokumenty_F.Dokumenty.Length - 1
                 licznik = licznik + 1
 
-                Dim NumerNIP As String = (JK_Kontrahenci.OddajKontrahenta_ID2NIP(JK_Dokumenty_F.Dokumenty(i).Naglowek.KntID) & "").ToString.Replace(" ", "").Replace("-", "").Trim()
+                Dim NumerNIP As String = (JK_Kontrahenci.OddajKontrahenta_ID2NIP(JK_Dokumenty_F.Dokumenty(i).Naglowek.KntID) & "").Replace(" ", "").Replace("-", "").Trim()
 
-                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_F.Dokumenty.Length & ") Generuję zapisy vat dla kontrahenta: " & NumerNIP & vbNewLine & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_F.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_F.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim, False, "", False, False)
-                TSL_Status.Text = "(" & licznik & " z " & JK_Dokumenty_F.Dokumenty.Length & ") Generuję zapisy dla: " & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_F.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_F.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim
+                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_F.Dokumenty.Length & ") Generuję zapisy vat dla kontrahenta: " & NumerNIP & vbNewLine & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_F.Dokumenty(i).Naglowek.KntID).NAZWA & "").Trim & vbNewLine & "Dokument: " & JK_Dokumenty_F.Dokumenty(i).Naglowek.NumerObcy.Trim, False, "", False, False)
+                TSL_Status.Text = "(" & licznik & " z " & JK_Dokumenty_F.Dokumenty.Length & ") Generuję zapisy dla: " & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_F.Dokumenty(i).Naglowek.KntID).NAZWA & "").Trim & vbNewLine & "Dokument: " & JK_Dokumenty_F.Dokumenty(i).Naglowek.NumerObcy.Trim
                 My.Application.DoEvents()
                 Try
                     JK_OPT_Sesja = JK_OPT_Login.CreateSession
@@ -514,7 +514,7 @@ Public Class Form1
                     If KRef.NipE.Length > 5 Then v.NipE = KRef.NipE
 
                     v.JPK_FA = 1
-                    v.Dokument = JK_Dokumenty_F.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim
+                    v.Dokument = JK_Dokumenty_F.Dokumenty(i).Naglowek.NumerObcy.Trim
                     v.Typ = 2
                     v.Rejestr = "Sprzedaż"
 
@@ -1214,13 +1214,13 @@ Public Class Form1
             For i = 0 To JK_Dokumenty_M.Dokumenty.Length - 1
                 licznik = licznik + 1
 
-                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_M.Dokumenty.Length & ") Generuję zapisy E.D. dla kontrahenta: " & (JK_Kontrahenci.OddajKontrahenta_ID2NIP(JK_Dokumenty_M.Dokumenty(i).Naglowek.KntID) & "").ToString.Trim & vbNewLine & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_M.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_M.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim, False, "", False, False)
-                TSL_Status.Text = "(" & licznik & " z " & JK_Dokumenty_M.Dokumenty.Length & ") Generuję zapisy dla: " & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_M.Dokumenty(i).Naglowek.KntID).NAZWA & "").ToString.Trim & vbNewLine & "Dokument: " & JK_Dokumenty_M.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim
+                Form_Status_Dodaj_Opis("(" & licznik & " z " & JK_Dokumenty_M.Dokumenty.Length & ") Generuję zapisy E.D. dla kontrahenta: " & (JK_Kontrahenci.OddajKontrahenta_ID2NIP(JK_Dokumenty_M.Dokumenty(i).Naglowek.KntID) & "").Trim & vbNewLine & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_M.Dokumenty(i).Naglowek.KntID).NAZWA & "").Trim & vbNewLine & "Dokument: " & JK_Dokumenty_M.Dokumenty(i).Naglowek.NumerObcy.Trim, False, "", False, False)
+                TSL_Status.Text = "(" & licznik & " z " & JK_Dokumenty_M.Dokumenty.Length & ") Generuję zapisy dla: " & (JK_Kontrahenci.OddajKontrahenta_ID(JK_Dokumenty_M.Dokumenty(i).Naglowek.KntID).NAZWA & "").Trim & vbNewLine & "Dokument: " & JK_Dokumenty_M.Dokumenty(i).Naglowek.NumerObcy.Trim
                 My.Application.DoEvents()
                 Try
                     E = Ed.AddNew
                     E.Podmiot = KKnt
-                    E.NumerObcy = JK_Dokumenty_M.Dokumenty(i).Naglowek.NumerObcy.ToString.Trim
+                    E.NumerObcy = JK_Dokumenty_M.Dokumenty(i).Naglowek.NumerObcy.Trim
 
                     E.Typ = IIf(JK_Dokumenty_M.Dokumenty(i).Naglowek.ZAKUP_SPRZEDAZ = "S", 101, 102)
                     E.Rejestr = IIf(JK_Dokumenty_M.Dokumenty(i).Naglowek.ZAKUP_SPRZEDAZ = "S", "PRZYCHODY", "KOSZTY")
