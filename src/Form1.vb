@@ -601,16 +601,12 @@ Public Class Form1
         OpenFileDialog1.ShowDialog()
         Me.Refresh()
 
-        Dim _Naglowki_Pol As Boolean = False
-        Dim _pom As String = "PLN"
-
         JK_Progres.Label.Text = "Wczytywanie danych..."
 
         ' On cancel the dialog leaves FileName as the "*.xml" placeholder set above. That
         ' placeholder is what marks "no file chosen".
         If OpenFileDialog1.FileName <> "*.xml" Then
             Module_JK_Progres.JK_Progres_Pokaz_Center_Form(Me, JK_Progres)
-            Dim dane_pliku As String = ""
             Try
                 '1-odczyt pliku
 
