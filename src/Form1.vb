@@ -608,8 +608,6 @@ Public Class Form1
         If OpenFileDialog1.FileName <> "*.xml" Then
             Module_JK_Progres.JK_Progres_Pokaz_Center_Form(Me, JK_Progres)
             Try
-                '1-odczyt pliku
-
                 Dim _xmlFile As New Xml.XmlDocument
                 _xmlFile.Load(OpenFileDialog1.FileName)
 
@@ -1164,9 +1162,6 @@ Public Class Form1
             End Try
             Connection_Baza = New System.Data.SqlClient.SqlConnection(_pom)
             Connection_Baza.Open()
-
-            '4i-połączenie z bazą
-            'jeżeli poprawnie zalogowano do bazy to nastąpi przejście dalej i zapamiętanie ustawień COM
 
             Tabela_WykonajPolecenie_Baza_Command = New System.Data.SqlClient.SqlCommand
 
