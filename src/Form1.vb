@@ -679,7 +679,7 @@ Public Class Form1
                                                                         Case "OBLICZANIE_WG_CEN"
                                                                             ' 1 when the text is "netto" in any case; any other
                                                                             ' text gives 2.
-                                                                            JK_Dokument.Naglowek.TypNB = IIf(_subnodeNaglowekDokumentu.InnerText.Trim.ToUpper = "Netto".ToUpper, 1, 2)
+                                                                            JK_Dokument.Naglowek.TypNB = IIf(_subnodeNaglowekDokumentu.InnerText.Trim.ToUpper = "NETTO", 1, 2)
 
                                                                         Case "TYP_DOKUMENTU"
                                                                             JK_Dokument.Naglowek.Typ_Dokumentu = _subnodeNaglowekDokumentu.InnerText.Trim
