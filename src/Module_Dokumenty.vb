@@ -142,16 +142,8 @@ Module Module_Dokumenty
                             ' Only net and gross totals are summed, e.g. 100/123 + 50/61.5 gives
                             ' 150/184.5. The incoming document's positions, VAT, currency totals
                             ' and other header fields are not carried over.
-                            Dim RazemNetto, RazemBrutto As Double
-
-                            RazemNetto = _Dokument.Naglowek.RazemNetto
-                            RazemBrutto = _Dokument.Naglowek.RazemBrutto
-
-                            RazemNetto += Dokument.Naglowek.RazemNetto
-                            RazemBrutto += Dokument.Naglowek.RazemBrutto
-
-                            _Dokument.Naglowek.RazemNetto = RazemNetto
-                            _Dokument.Naglowek.RazemBrutto = RazemBrutto
+                            _Dokument.Naglowek.RazemNetto += Dokument.Naglowek.RazemNetto
+                            _Dokument.Naglowek.RazemBrutto += Dokument.Naglowek.RazemBrutto
 
                             DokumentDocelowy.Dokumenty(i) = _Dokument
 
