@@ -88,7 +88,7 @@ Public Class Form1
                 ' committed by sesja_KNT.Save below.
                 rKontrahent_KNT = Podmioty.addNew
 
-                Dim SearchVATDefinition As String() =
+                Dim Prefiksy_VAT_UE As String() =
                     New String() {"AT", "BE", "CY", "CZ", "DK", "EE", "FI", "FR", "EL", "ES", "NL", "IE", "LT", "LU", "LV", "MT", "DE", "PL", "PT", "SK", "SI", "SE", "HU", "GB", "IT"}
 
                 ' A value starting with "_" is treated as a customer code rather than a tax
@@ -108,7 +108,7 @@ Public Class Form1
                             ' A two-letter prefix from the list moves into NIPKraj and only the
                             ' rest stays as the number. For example, "DE123456789" gives NIPKraj
                             ' "DE" and the number "123456789", with Export 3.
-                            If Array.IndexOf(SearchVATDefinition, Mid(_NumerNIP, 1, 2)) >= 0 Then
+                            If Array.IndexOf(Prefiksy_VAT_UE, Mid(_NumerNIP, 1, 2)) >= 0 Then
                                 rKontrahent_KNT.Export = 3
                                 rKontrahent_KNT.NumerNIP.NIPKraj = Mid(_NumerNIP, 1, 2)
                                 _NumerNIP = Mid(_NumerNIP, 3).Trim
